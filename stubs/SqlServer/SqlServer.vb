@@ -64,7 +64,7 @@ Module SqlServer
     End Sub
 
     ''' <summary>The T-SQL statement in SQLite's dialect.</summary>
-    Public Function Dialekt(sql As String) As String
+    Private Function Dialekt(sql As String) As String
         Dim z As String() = {
             "(?im)^\s*SET\s+\w+\s+(ON|OFF)\s*$", "",
             "(?is)IF\s+NOT\s+EXISTS\s*\(.*?\)\s*CREATE\s+TABLE", "CREATE TABLE IF NOT EXISTS",
@@ -93,6 +93,10 @@ Module SqlServer
                 Do While r.Read()
                     Dim v(r.FieldCount - 1) As Object
                     r.GetValues(v)
+                    For i As Integer = 0 To v.Length - 1
+                        ' REAL columns come as Single: read them again at full precision
+                        If TypeOf v(i) Is Single Then v(i) = r.GetDouble(i)
+                    Next
                     wiersze.Add(v)
                 Loop
                 ' Each column's kind: 0 INTN 8, 1 FLTN 8, 2 DATETIMN 8, 3 NVARCHAR
