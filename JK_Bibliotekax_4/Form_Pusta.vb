@@ -12,8 +12,8 @@ Public Class Form_Pusta
         Loop
         Dim y As Integer = 32
         For Each p As Par_Dodatkowy In MyApp_Par_Dodatkowe.Values
-            Dim c As Control = IIf(p.Typ = Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow.ComboBox, New ComboBox, New TextBox)
-            If p.Elementy IsNot Nothing Then CType(c, ComboBox).Items.AddRange(p.Elementy)
+            Dim c As Control = If(p.Typ = Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow.ComboBox, New ComboBox, CType(New TextBox, Control))
+            If TypeOf c Is ComboBox Then CType(c, ComboBox).Items.AddRange(p.Elementy)
             c.Name = p.Nazwa
             c.Text = Rejestr_Odczytaj(p.Nazwa, False)
             c.SetBounds(256, y, 250, 20)

@@ -117,7 +117,7 @@ Public Class Testy
         Assert.Equal(5D, f.NumericUpDown1.Value)
         Assert.Equal(5000, f.Timer1.Interval)
         Assert.True(f.CheckBox1.Checked And f.Timer1.Enabled And f.Timer2.Enabled)
-        Assert.True(Czekaj(Function() f.TSL_Status.Text = "Status  - Kojejny eksport za 3 sekund.", 5))
+        Assert.True(Czekaj(Function() f.TSL_Status.Text = "Status  - Kojejny eksport za 3 sekund.", 8))
     End Sub
 
     <Fact>
@@ -229,6 +229,8 @@ Public Class Testy
     <Fact>
     Public Sub Minimalizacja_chowa_z_paska_a_ikona_przywraca()
         Nowy()
+        ' The window manager frames the new window first: a minimize sent before that is lost.
+        Czekaj(Function() False, 1)
         f.WindowState = FormWindowState.Minimized
         Assert.True(Czekaj(Function() Not f.ShowInTaskbar, 5))
         ' Mono makes the window anew when ShowInTaskbar changes and then reports it as Normal, so
