@@ -134,10 +134,12 @@ Public Class Form1
         Dim t As String = TSL_Status.Text
 
         Refresh()
-        ' The timers are stopped for the whole run because DoEvents inside the export loop handles
-        ' pending messages, and a tick must not start a second run in the middle of it.
+        ' The timers and the button are stopped for the whole run because DoEvents inside the export
+        ' loop handles pending messages, and a tick or a click must not start a second run in the
+        ' middle of it.
         Timer1.Enabled = False
         Timer2.Enabled = False
+        Button1.Enabled = False
 
         Dim _Kolumny As String = "count(CDN.VatNag.VaN_DataZap)"
         Dim _Tabele As String = "CDN.VatNag LEFT OUTER JOIN JK_OPT2STREAMsoft_Zalberix ON CDN.VatNag.VaN_VaNID = JK_OPT2STREAMsoft_Zalberix.JK_OPT2STREAMsoft_Zalberix_VaNID"
@@ -148,22 +150,25 @@ Public Class Form1
 
         Dim _DT As DataTable = Tabela_Select(_Kolumny, _Tabele, _Where, "", False, 0)
 
-        If _DT.Rows.Count > 0 AndAlso CInt(_DT.Rows(0).Item(0)) > 0 Then
-            Timer1.Enabled = False
-            Timer2.Enabled = False
-            ' Both passes run whenever anything of either type is pending. Each pass writes its
-            ' own log file, even when its type has nothing to export.
-            Eksportuj_Dane(True)
-            Eksportuj_Dane(False)
-        End If
-
-        ' The timers are restored from the checkbox, and the countdown restarts only when
-        ' automatic mode is on.
-        Timer1.Enabled = CheckBox1.Checked
-        Timer2.Enabled = CheckBox1.Checked
-        If CheckBox1.Checked Then __czas = NumericUpDown1.Value
-        TSL_Status.Visible = True
-        TSL_Status.Text = "Status " & IIf(CheckBox1.Checked, " - Kojejny eksport za " & __czas & " sekund.", " - oczekiwanie na eksport wstrzymane")
+        Try
+            If _DT.Rows.Count > 0 AndAlso CInt(_DT.Rows(0).Item(0)) > 0 Then
+                Timer1.Enabled = False
+                Timer2.Enabled = False
+                ' Both passes run whenever anything of either type is pending. Each pass writes its
+                ' own log file, even when its type has nothing to export.
+                Eksportuj_Dane(True)
+                Eksportuj_Dane(False)
+            End If
+        Finally
+            ' The timers and the button are restored, also when the export fails. The timers follow
+            ' the checkbox, and the countdown restarts only when automatic mode is on.
+            Timer1.Enabled = CheckBox1.Checked
+            Timer2.Enabled = CheckBox1.Checked
+            Button1.Enabled = True
+            If CheckBox1.Checked Then __czas = NumericUpDown1.Value
+            TSL_Status.Visible = True
+            TSL_Status.Text = "Status " & IIf(CheckBox1.Checked, " - Kojejny eksport za " & __czas & " sekund.", " - oczekiwanie na eksport wstrzymane")
+        End Try
     End Sub
 
     Private Sub Eksportuj_Dane(_Czy_Sprzedaz As Boolean)
@@ -202,10 +207,11 @@ Public Class Form1
         If _DT.Rows.Count > 0 Then
             Dim Komunikat_Koncowy As String = "Eksport przebiegł pomyślnie."
 
+            Dim writer As IO.TextWriter = Nothing
             Try
                 ' Code page 1250 is used for Polish characters, and False means an existing file
                 ' with the same name is overwritten.
-                Dim writer As IO.TextWriter = New IO.StreamWriter((_folder & Filename_LOG).ToString, False, System.Text.Encoding.GetEncoding(1250))
+                writer = New IO.StreamWriter((_folder & Filename_LOG).ToString, False, System.Text.Encoding.GetEncoding(1250))
                 Dim var23 As Double = 0.0
                 Dim var22 As Double = 0.0
                 Dim var8 As Double = 0.0
@@ -266,10 +272,10 @@ Public Class Form1
                     _linia &= _Dokument.Item("VaN_KntUlica") & " " & _Dokument.Item("VaN_KntNrDomu") & IIf(_Dokument.Item("VaN_KntNrLokalu").ToString.Trim <> "", " / " & _Dokument.Item("VaN_KntNrLokalu"), "") & ";"
 
                     ' VAN_DANEKONTRAHENTA_KOD 
-                    _linia &= _Dokument.Item("VaN_KntMiasto") & ";"
+                    _linia &= _Dokument.Item("VaN_KntKodPocztowy") & ";"
 
                     ' VAN_DANEKONTRAHENTA_MIASTO 
-                    _linia &= _Dokument.Item("VaN_KntKodPocztowy") & ";"
+                    _linia &= _Dokument.Item("VaN_KntMiasto") & ";"
 
                     ' VAN_DANEKONTRAHENTA_NRIDENTYFIK 
                     _linia &= _Dokument.Item("VaN_KntNipE") & ";"
@@ -411,7 +417,7 @@ Public Class Form1
                     _linia &= Format(_Dokument.Item("VaN_DataOpe"), "dd-MM-yyyy") & ";"
 
                     ' VAN_DATAWYSTAWIENIA 
-                    _linia &= Format(_Dokument.Item("VaN_DataOpe"), "dd-MM-yyyy") & ";"
+                    _linia &= Format(_Dokument.Item("VaN_DataWys"), "dd-MM-yyyy") & ";"
 
                     ' VAN_Czy_Wliczyc_do_Limitu_MP 
                     _linia &= IIf(_Dokument.Item("VaN_MalyPod") = 1, "T", "N") & ";"
@@ -449,7 +455,7 @@ Public Class Form1
                 ' stays only in the local folder.
                 If Module_JK_Licencja._Licencja_WersjaNr > 0 Then
                     Try
-                        Dim _adres_FTP As String = CType(JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False), String) & IIf(InStrRev(JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False).ToString, "/") = 1, "", "/") & JK_Rejestry.Rejestr_Odczytaj("Katalog FTP", False).ToString & IIf(InStrRev(JK_Rejestry.Rejestr_Odczytaj("Katalog FTP", False).ToString, "/") = 1, "", "/") & Filename_LOG
+                        Dim _adres_FTP As String = CType(JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False), String) & IIf(JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False).ToString.EndsWith("/"), "", "/") & JK_Rejestry.Rejestr_Odczytaj("Katalog FTP", False).ToString & IIf(JK_Rejestry.Rejestr_Odczytaj("Katalog FTP", False).ToString.EndsWith("/"), "", "/") & Filename_LOG
 
                         Dim File_To_Send As String = (_folder & Filename_LOG).ToString
 
@@ -480,6 +486,7 @@ Public Class Form1
                 End If
 
             Catch ex As IO.IOException
+                If writer IsNot Nothing Then writer.Close()
                 Komunikat_Koncowy = "Eksport z błędami!" & vbCrLf & ex.Message
                 NotifyIcon1.ShowBalloonTip(150000, Me.Text, "Zakończono eksport danych." & vbCrLf & vbCrLf & Komunikat_Koncowy, ToolTipIcon.Info)
                 sw.WriteLine(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; Zakończono eksport danych." & Komunikat_Koncowy)

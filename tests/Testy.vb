@@ -126,11 +126,17 @@ Public Class Testy
         Dokument(2, 2, "FS/2", #3/6/2024#, 23, 10, 2.3)
         Dokument(3, 1, "FZ/1", #3/7/2024#, 8, 40, 3.2)
         Nowy()
+        ' A click that comes a second into the export loop, while it handles messages, must not start
+        ' a second run.
+        f.BeginInvoke(New Action(Sub()
+                                     Threading.Thread.Sleep(1000)
+                                     f.Button1.PerformClick()
+                                 End Sub))
         f.Button1.PerformClick()
         Dim cp1250 As Text.Encoding = Text.Encoding.GetEncoding(1250)
         Dim sprzedaz As String() = File.ReadAllLines(Directory.GetFiles(Eksport, "Eksport_Sprzedaz_*").Single, cp1250)
         Assert.Equal(2, sprzedaz.Length)
-        Assert.Equal("FS/1;05-03-2024;197.54;7;;Zakład Łódź;Piękna 5 / 2;Łódź;90-001;PL123;Sprzedaż;S;N;N;1;N;23%:100:23;22%:0:0;8%:50.5:4.04;7%:0:0;zw:20:0;0%:0:0;np:0:0;0np:0:0;6%:0:0;5%:0:0;4%:0:0;3%:0:0;npU:0:0;0%P:0:0;;;;;;;;;Zakład Łódź Sp. z o.o.;0.00;0.00;0.00;7;N;PL;0.00;0.00;0.00;04-03-2024;04-03-2024;N;150.5;0.0000;0.0000;N;", sprzedaz(0))
+        Assert.Equal("FS/1;05-03-2024;197.54;7;;Zakład Łódź;Piękna 5 / 2;90-001;Łódź;PL123;Sprzedaż;S;N;N;1;N;23%:100:23;22%:0:0;8%:50.5:4.04;7%:0:0;zw:20:0;0%:0:0;np:0:0;0np:0:0;6%:0:0;5%:0:0;4%:0:0;3%:0:0;npU:0:0;0%P:0:0;;;;;;;;;Zakład Łódź Sp. z o.o.;0.00;0.00;0.00;7;N;PL;0.00;0.00;0.00;04-03-2024;05-03-2024;N;150.5;0.0000;0.0000;N;", sprzedaz(0))
         Assert.StartsWith("FZ/1;07-03-2024;43.2;7;;", File.ReadAllLines(Directory.GetFiles(Eksport, "Eksport_Zakup_*").Single, cp1250).Single)
         Assert.Equal(2, Directory.GetFiles(Eksport, "LOG_Eksport_*").Length)
         Assert.Equal(3L, Wyeksportowane())
@@ -179,6 +185,13 @@ Public Class Testy
         Assert.True(Czekaj(Function() Wyeksportowane() = 1, 10))
         Assert.Equal("1", Rejestr_Odczytaj("Interwal", False))
         Assert.Equal("1", Rejestr_Odczytaj("Automat", False))
+        ' A log file that can't be made stops the run with an error, and the next runs stay due.
+        For i As Integer = 0 To 5
+            Directory.CreateDirectory(Path.Combine(Eksport, "LOG_Eksport_Sprzedaz_" & Format(Now.AddSeconds(i), "yyyyMMdd_HHmmss") & ".txt"))
+        Next
+        Dokument(2, 2, "FS/2", #3/5/2024#, 23, 100, 23)
+        Assert.Throws(Of UnauthorizedAccessException)(Sub() f.Button1.PerformClick())
+        Assert.True(f.Timer1.Enabled And f.Timer2.Enabled And f.Button1.Enabled)
     End Sub
 
     <Fact>
