@@ -186,6 +186,8 @@ Public Class Testy
         Assert.Equal("1", Rejestr_Odczytaj("Interwal", False))
         Assert.Equal("1", Rejestr_Odczytaj("Automat", False))
         ' A log file that can't be made stops the run with an error, and the next runs stay due.
+        ' The names start a second after the automatic run's own log.
+        Czekaj(Function() False, 1)
         For i As Integer = 0 To 5
             Directory.CreateDirectory(Path.Combine(Eksport, "LOG_Eksport_Sprzedaz_" & Format(Now.AddSeconds(i), "yyyyMMdd_HHmmss") & ".txt"))
         Next
