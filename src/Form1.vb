@@ -81,7 +81,7 @@ Public Class Form1
         If Tag = False Then End
 
         ' This runs on every start, and the IF NOT EXISTS guard makes a repeat run harmless.
-        Tabeal_CDN_JK_OPT2STREAMsoft_Zalberix()
+        Tabela_CDN_JK_OPT2STREAMsoft_Zalberix()
     End Sub
 
     Public Function LogowanieAutomatyczne() As Boolean
@@ -507,7 +507,7 @@ Public Class Form1
         TSL_Status.Text = "Status " & IIf(CheckBox1.Checked, " - Kojejny eksport za " & __czas & " sekund.", " - oczekiwanie na eksport wstrzymane")
     End Sub
 
-    Public Sub Tabeal_CDN_JK_OPT2STREAMsoft_Zalberix()
+    Public Sub Tabela_CDN_JK_OPT2STREAMsoft_Zalberix()
         Dim _SQL_Statement As String = ""
 
         _SQL_Statement &= "SET ANSI_NULLS ON" & vbCrLf
