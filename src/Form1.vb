@@ -212,35 +212,35 @@ Public Class Form1
                 ' Code page 1250 is used for Polish characters, and False means an existing file
                 ' with the same name is overwritten.
                 writer = New IO.StreamWriter((_folder & Filename_LOG).ToString, False, System.Text.Encoding.GetEncoding(1250))
-                Dim var23 As Double = 0.0
-                Dim var22 As Double = 0.0
-                Dim var8 As Double = 0.0
-                Dim var7 As Double = 0.0
-                Dim varzw As Double = 0.0
-                Dim var0 As Double = 0.0
-                Dim varnp As Double = 0.0
-                Dim var0np As Double = 0.0
-                Dim var6 As Double = 0.0
-                Dim var5 As Double = 0.0
-                Dim var4 As Double = 0.0
-                Dim var3 As Double = 0.0
-                Dim varnpU As Double = 0.0
-                Dim var0PN As Double = 0.0
+                Dim netto23 As Double = 0.0
+                Dim netto22 As Double = 0.0
+                Dim netto8 As Double = 0.0
+                Dim netto7 As Double = 0.0
+                Dim nettozw As Double = 0.0
+                Dim netto0 As Double = 0.0
+                Dim nettonp As Double = 0.0
+                Dim netto0np As Double = 0.0
+                Dim netto6 As Double = 0.0
+                Dim netto5 As Double = 0.0
+                Dim netto4 As Double = 0.0
+                Dim netto3 As Double = 0.0
+                Dim nettonpU As Double = 0.0
+                Dim netto0PN As Double = 0.0
 
-                Dim varnet23 As Double = 0.0
-                Dim varnet22 As Double = 0.0
-                Dim varnet8 As Double = 0.0
-                Dim varnet7 As Double = 0.0
-                Dim varnetzw As Double = 0.0
-                Dim varnet0 As Double = 0.0
-                Dim varnetnp As Double = 0.0
-                Dim varnet0np As Double = 0.0
-                Dim varnet6 As Double = 0.0
-                Dim varnet5 As Double = 0.0
-                Dim varnet4 As Double = 0.0
-                Dim varnet3 As Double = 0.0
-                Dim varnetnpU As Double = 0.0
-                Dim varnet0PN As Double = 0.0
+                Dim vat23 As Double = 0.0
+                Dim vat22 As Double = 0.0
+                Dim vat8 As Double = 0.0
+                Dim vat7 As Double = 0.0
+                Dim vatzw As Double = 0.0
+                Dim vat0 As Double = 0.0
+                Dim vatnp As Double = 0.0
+                Dim vat0np As Double = 0.0
+                Dim vat6 As Double = 0.0
+                Dim vat5 As Double = 0.0
+                Dim vat4 As Double = 0.0
+                Dim vat3 As Double = 0.0
+                Dim vatnpU As Double = 0.0
+                Dim vat0PN As Double = 0.0
 
                 For Each _Dokument As DataRow In _DT.Rows
                     TSL_Status.Text = "Eksportuję dokument " & _Dokument.Item("VaN_Dokument")
@@ -302,81 +302,80 @@ Public Class Form1
 
                     ' Należy rozdzielić kwoty zgodnie ze stawkami 
 
-                    var23 = 0.0
+                    netto23 = 0.0
                     ' All buckets are reset for each document so the totals of the previous
                     ' invoice do not carry into this line.
-                    var22 = 0.0
-                    var8 = 0.0
-                    var7 = 0.0
-                    varzw = 0.0
-                    var0 = 0.0
-                    varnp = 0.0
-                    var0np = 0.0
-                    var6 = 0.0
-                    var5 = 0.0
-                    var4 = 0.0
-                    var3 = 0.0
-                    varnpU = 0.0
-                    var0PN = 0.0
+                    netto22 = 0.0
+                    netto8 = 0.0
+                    netto7 = 0.0
+                    nettozw = 0.0
+                    netto0 = 0.0
+                    nettonp = 0.0
+                    netto0np = 0.0
+                    netto6 = 0.0
+                    netto5 = 0.0
+                    netto4 = 0.0
+                    netto3 = 0.0
+                    nettonpU = 0.0
+                    netto0PN = 0.0
 
-                    varnet23 = 0.0
-                    varnet22 = 0.0
-                    varnet8 = 0.0
-                    varnet7 = 0.0
-                    varnetzw = 0.0
-                    varnet0 = 0.0
-                    varnetnp = 0.0
-                    varnet0np = 0.0
-                    varnet6 = 0.0
-                    varnet5 = 0.0
-                    varnet4 = 0.0
-                    varnet3 = 0.0
-                    varnetnpU = 0.0
-                    varnet0PN = 0.0
+                    vat23 = 0.0
+                    vat22 = 0.0
+                    vat8 = 0.0
+                    vat7 = 0.0
+                    vatzw = 0.0
+                    vat0 = 0.0
+                    vatnp = 0.0
+                    vat0np = 0.0
+                    vat6 = 0.0
+                    vat5 = 0.0
+                    vat4 = 0.0
+                    vat3 = 0.0
+                    vatnpU = 0.0
+                    vat0PN = 0.0
 
                     Dim dane_VatTab As DataTable = Tabela_Select("*", "cdn.VatTab", "VaT_VaNID = " & _Dokument.Item("VaN_VaNID"), "", False, 0)
                     For Each r As DataRow In dane_VatTab.Rows
                         ' The rate is converted to Integer before matching, so only the
-                        ' whole-number rates 23, 8, 5 and 3 get their own buckets. The var*
-                        ' variables sum VaT_Netto and the varnet* variables sum VaT_VAT.
+                        ' whole-number rates 23, 8, 5 and 3 get their own buckets.
                         Select Case CType(r.Item("VaT_Stawka"), Integer)
                             Case 23
-                                var23 += r.Item("VaT_Netto")
-                                varnet23 += r.Item("VaT_VAT")
+                                netto23 += r.Item("VaT_Netto")
+                                vat23 += r.Item("VaT_VAT")
                             Case 8
-                                var8 += r.Item("VaT_Netto")
-                                varnet8 += r.Item("VaT_VAT")
+                                netto8 += r.Item("VaT_Netto")
+                                vat8 += r.Item("VaT_VAT")
                             Case 5
-                                var5 += r.Item("VaT_Netto")
-                                varnet5 += r.Item("VaT_VAT")
+                                netto5 += r.Item("VaT_Netto")
+                                vat5 += r.Item("VaT_VAT")
                             Case 3
-                                var3 += r.Item("VaT_Netto")
-                                varnet3 += r.Item("VaT_VAT")
+                                netto3 += r.Item("VaT_Netto")
+                                vat3 += r.Item("VaT_VAT")
                             ' Any other rate adds only its net amount to the zw bucket. For
                             ' example, a row with rate 0 and net 200 adds 200 to zw, and its VAT
                             ' is added nowhere.
                             Case Else
-                                varzw += r.Item("VaT_Netto")
+                                nettozw += r.Item("VaT_Netto")
                         End Select
                     Next
                     ' Each rate field has the form rate:net:vat. Double.ToString follows the
                     ' current culture, so a comma decimal separator is replaced. For example, net
                     ' 100,5 and VAT 23,12 become "23%:100.5:23.12;". Buckets that no case fills
                     ' always print 0.
-                    _linia &= "23%:" & var23.ToString.Replace(",", ".") & ":" & varnet23.ToString.Replace(",", ".") & ";"
-                    _linia &= "22%:" & var22.ToString.Replace(",", ".") & ":" & varnet22.ToString.Replace(",", ".") & ";"
-                    _linia &= "8%:" & var8.ToString.Replace(",", ".") & ":" & varnet8.ToString.Replace(",", ".") & ";"
-                    _linia &= "7%:" & var7.ToString.Replace(",", ".") & ":" & varnet7.ToString.Replace(",", ".") & ";"
-                    _linia &= "zw:" & varzw.ToString.Replace(",", ".") & ":" & varnetzw.ToString.Replace(",", ".") & ";"
-                    _linia &= "0%:" & var0.ToString.Replace(",", ".") & ":" & varnet0.ToString.Replace(",", ".") & ";"
-                    _linia &= "np:" & varnp.ToString.Replace(",", ".") & ":" & varnetnp.ToString.Replace(",", ".") & ";"
-                    _linia &= "0np:" & var0np.ToString.Replace(",", ".") & ":" & varnet0np.ToString.Replace(",", ".") & ";"
-                    _linia &= "6%:" & var6.ToString.Replace(",", ".") & ":" & varnet6.ToString.Replace(",", ".") & ";"
-                    _linia &= "5%:" & var5.ToString.Replace(",", ".") & ":" & varnet5.ToString.Replace(",", ".") & ";"
-                    _linia &= "4%:" & var4.ToString.Replace(",", ".") & ":" & varnet4.ToString.Replace(",", ".") & ";"
-                    _linia &= "3%:" & var3.ToString.Replace(",", ".") & ":" & varnet3.ToString.Replace(",", ".") & ";"
-                    _linia &= "npU:" & varnpU.ToString.Replace(",", ".") & ":" & varnetnpU.ToString.Replace(",", ".") & ";"
-                    _linia &= "0%P:" & var0PN.ToString.Replace(",", ".") & ":" & varnet0PN.ToString.Replace(",", ".") & ";"
+                    _linia &= "23%:" & netto23.ToString.Replace(",", ".") & ":" & vat23.ToString.Replace(",", ".") & ";"
+                    _linia &= "22%:" & netto22.ToString.Replace(",", ".") & ":" & vat22.ToString.Replace(",", ".") & ";"
+                    _linia &= "8%:" & netto8.ToString.Replace(",", ".") & ":" & vat8.ToString.Replace(",", ".") & ";"
+                    _linia &= "7%:" & netto7.ToString.Replace(",", ".") & ":" & vat7.ToString.Replace(",", ".") & ";"
+                    _linia &= "zw:" & nettozw.ToString.Replace(",", ".") & ":" & vatzw.ToString.Replace(",", ".") & ";"
+                    _linia &= "0%:" & netto0.ToString.Replace(",", ".") & ":" & vat0.ToString.Replace(",", ".") & ";"
+                    _linia &= "np:" & nettonp.ToString.Replace(",", ".") & ":" & vatnp.ToString.Replace(",", ".") & ";"
+                    _linia &= "0np:" & netto0np.ToString.Replace(",", ".") & ":" & vat0np.ToString.Replace(",", ".") & ";"
+                    _linia &= "6%:" & netto6.ToString.Replace(",", ".") & ":" & vat6.ToString.Replace(",", ".") & ";"
+                    _linia &= "5%:" & netto5.ToString.Replace(",", ".") & ":" & vat5.ToString.Replace(",", ".") & ";"
+                    _linia &= "4%:" & netto4.ToString.Replace(",", ".") & ":" & vat4.ToString.Replace(",", ".") & ";"
+                    _linia &= "3%:" & netto3.ToString.Replace(",", ".") & ":" & vat3.ToString.Replace(",", ".") & ";"
+                    _linia &= "npU:" & nettonpU.ToString.Replace(",", ".") & ":" & vatnpU.ToString.Replace(",", ".") & ";"
+                    _linia &= "0%P:" & netto0PN.ToString.Replace(",", ".") & ":" & vat0PN.ToString.Replace(",", ".") & ";"
 
 
                     ' These are eight empty fields that keep the column positions the receiving
@@ -424,7 +423,7 @@ Public Class Form1
 
                     ' This is the sum of the net amounts for rates 23, 8, 5 and 3 only, so the zw
                     ' bucket is left out. For example, 100 at 23% plus 50 at 8% gives "150".
-                    _linia &= (var23 + var8 + var5 + var3).ToString.Replace(",", ".") & ";"
+                    _linia &= (netto23 + netto8 + netto5 + netto3).ToString.Replace(",", ".") & ";"
 
                     ' VAN_PRECYZJA_ROZNICA 
                     _linia &= "0.0000;"
