@@ -131,8 +131,6 @@ Public Class Form1
             Exit Sub
         End If
 
-        Dim t As String = TSL_Status.Text
-
         Refresh()
         ' The timers and the button are stopped for the whole run because DoEvents inside the export
         ' loop handles pending messages, and a tick or a click must not start a second run in the
@@ -177,8 +175,8 @@ Public Class Form1
         ' same folder.
         Dim Filename_LOG As String = "Eksport_" & IIf(_Czy_Sprzedaz, "Sprzedaz", "Zakup") & "_" & Format(Now, "yyyyMMdd_HHmmss") & ".txt"
         ' File names are appended to this path with no separator added.
-        Dim _folder As String = Module_JK_Funkcje.JK_LastChar(CType(JK_Rejestry.Rejestr_Odczytaj("Folder plików eksportu", False), String), "\")
-        Dim sw As IO.TextWriter = New IO.StreamWriter((_folder & "LOG_" & Filename_LOG).ToString)
+        Dim _folder As String = Module_JK_Funkcje.JK_LastChar(JK_Rejestry.Rejestr_Odczytaj("Folder plików eksportu", False), "\")
+        Dim sw As IO.TextWriter = New IO.StreamWriter(_folder & "LOG_" & Filename_LOG)
         Refresh()
 
         NotifyIcon1.ShowBalloonTip(1500, Me.Text, "Rozpoczynam eksport danych...", ToolTipIcon.Info)
@@ -200,7 +198,6 @@ Public Class Form1
 
 
         Refresh()
-        Dim _Export_Z_Bledami As Integer = 0
 
         ' With no rows, no data file is created and nothing is uploaded. Only the log records the
         ' empty run.
@@ -211,7 +208,7 @@ Public Class Form1
             Try
                 ' Code page 1250 is used for Polish characters, and False means an existing file
                 ' with the same name is overwritten.
-                writer = New IO.StreamWriter((_folder & Filename_LOG).ToString, False, System.Text.Encoding.GetEncoding(1250))
+                writer = New IO.StreamWriter(_folder & Filename_LOG, False, System.Text.Encoding.GetEncoding(1250))
                 Dim netto23 As Double = 0.0
                 Dim netto22 As Double = 0.0
                 Dim netto8 As Double = 0.0
@@ -456,7 +453,7 @@ Public Class Form1
                     Try
                         Dim _adres_FTP As String = CType(JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False), String) & IIf(JK_Rejestry.Rejestr_Odczytaj("Adres FTP", False).ToString.EndsWith("/"), "", "/") & JK_Rejestry.Rejestr_Odczytaj("Katalog FTP", False).ToString & IIf(JK_Rejestry.Rejestr_Odczytaj("Katalog FTP", False).ToString.EndsWith("/"), "", "/") & Filename_LOG
 
-                        Dim File_To_Send As String = (_folder & Filename_LOG).ToString
+                        Dim File_To_Send As String = _folder & Filename_LOG
 
                         Dim request As System.Net.FtpWebRequest = DirectCast(System.Net.WebRequest.Create(_adres_FTP), System.Net.FtpWebRequest)
                         request.Credentials = New Net.NetworkCredential(JK_Rejestry.Rejestr_Odczytaj("Użytkownik FTP", False).ToString, JK_Rejestry.Rejestr_Odczytaj("Hasło FTP", False).ToString)
