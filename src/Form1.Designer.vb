@@ -116,7 +116,7 @@ Partial Class Form1
         Me.NumericUpDown1.Name = "NumericUpDown1"
         Me.NumericUpDown1.Size = New System.Drawing.Size(75, 20)
         Me.NumericUpDown1.TabIndex = 25
-        Me.NumericUpDown1.TextAlign = 1
+        Me.NumericUpDown1.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.NumericUpDown1.Value = New Decimal(New Integer() {3600, 0, 0, 0})
         '
         'Timer2
