@@ -299,9 +299,9 @@ Public Class Form1
 
                     ' Należy rozdzielić kwoty zgodnie ze stawkami 
 
-                    netto23 = 0.0
                     ' All buckets are reset for each document so the totals of the previous
                     ' invoice do not carry into this line.
+                    netto23 = 0.0
                     netto22 = 0.0
                     netto8 = 0.0
                     netto7 = 0.0
